@@ -165,6 +165,9 @@ Err_Renamed:
         ' Keeps the runtime from finalizing this instance a second time after the explicit call.
         GC.SuppressFinalize(Me)
     End Sub
+    Protected Overrides Sub Finalize()
+        Class_Terminate_Renamed()
+    End Sub
 
     Public ReadOnly Property szGUID() As String
         Get

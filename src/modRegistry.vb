@@ -58,5 +58,27 @@ Module modRegistry
     ''' </summary>
     Public Const CURRENT_USER_PATH As String = "Software\Ixdalin\RPS\"
 
+    ''' <summary>
+    ''' Reads sKey of HKEY_LOCAL_MACHINE\LOCAL_MACHINE_PATH\sAppName\sSection; a missing key or value
+    ''' gives sDefault.
+    ''' </summary>
+    Public Function ReadFromRegistry(ByVal sAppName As String, ByVal sSection As String, ByVal sKey As String, ByVal sDefault As String) As String
+        Dim oKey As Microsoft.Win32.RegistryKey
+
+        ReadFromRegistry = sDefault
+        oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(LOCAL_MACHINE_PATH & sAppName & "\" & sSection)
+        If Not oKey Is Nothing Then
+            ReadFromRegistry = CStr(oKey.GetValue(sKey, sDefault))
+            oKey.Close()
+        End If
+    End Function
+
+    Public Sub WriteToRegistry(ByVal sAppName As String, ByVal sSection As String, ByVal sKey As String, ByVal sValue As String)
+        Dim oKey As Microsoft.Win32.RegistryKey
+
+        oKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(LOCAL_MACHINE_PATH & sAppName & "\" & sSection)
+        oKey.SetValue(sKey, sValue)
+        oKey.Close()
+    End Sub
 
 End Module
