@@ -154,6 +154,15 @@ int CloseHandle(intptr_t handle)
     return 1;
 }
 
+/* Windows closes the handles a process leaves open when it ends. */
+__attribute__((destructor)) static void close_all(void)
+{
+    long i;
+    if (pthread_mutex_trylock(&lock) != 0) return;
+    pthread_mutex_unlock(&lock);
+    for (i = 1; i <= slots; i++) CloseHandle(i);
+}
+
 /* Qpro32.dll: a logical right shift. */
 int ShiftLR(int value, int bits)
 {
