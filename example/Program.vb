@@ -44,7 +44,7 @@ Module Program
         Current.Load(m_Queue.CurrentMsgGUID)
         Dim Msg As clsMessage = Current.FirstMsg
 
-        Console.WriteLine("{0}: {1}", Msg.Name, String.Join(" ", CType(Msg.Data, Byte())))
+        Console.WriteLine("{0}: {1}", Msg.Name, String.Join(" ", If(CType(Msg.Data, Byte()), New Byte() {})))
         ' Frees the slot, so the queue moves the next message in.
         Current.FirstMsgGUID = m_Queue.CurrentMsgGUID
         m_iSent += 1
