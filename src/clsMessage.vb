@@ -64,6 +64,7 @@ Friend Class clsMessage
             ' The section handle is closed here so a failed map does not leave it open. The
             ' instance stays unusable because the view pointer is zero.
             CloseHandle(m_lFileHandle)
+            m_lFileHandle = IntPtr.Zero
             Err.Raise(Err.LastDllError)
         End If
 
@@ -72,7 +73,7 @@ Friend Class clsMessage
         If lLastError <> 183 Then 'ERROR_ALREADY_EXISTS
             ' Stamps the identifier into the first 76 bytes so szGUID can read it back from any
             ' process.
-            CopyMemoryStr(m_lMapViewPtr.ToInt32, sGUID, 76)
+            CopyMemoryStr(m_lMapViewPtr.ToInt64, sGUID, 76)
         Else
 
         End If
@@ -127,6 +128,7 @@ Err_Renamed:
 
         If m_lMapViewPtr.Equals(IntPtr.Zero) Then
             CloseHandle(m_lFileHandle)
+            m_lFileHandle = IntPtr.Zero
             Err.Raise(Err.LastDllError)
         End If
 
@@ -142,6 +144,7 @@ Err_Renamed:
                 .Add(Err.Number.ToString, , , , Today, TimeOfDay, , mcMODULE_NAME, _
                      "Load()", , , , , gWarningLevel)
                 .AddlText = ""
+                .LogError()
                 .Clear()
             End With
         End If
@@ -178,7 +181,7 @@ Err_Renamed:
 
             End If
 
-            CopyMemoryToStr(szGUID, m_lMapViewPtr.ToInt32, 76)
+            CopyMemoryToStr(szGUID, m_lMapViewPtr.ToInt64, 76)
 
         End Get
     End Property
@@ -195,7 +198,7 @@ Err_Renamed:
             Dim iDestBin(0) As Short
             '      source data offset = m_lMapViewPtr + 78 ( bytes
             '           data size bytes = bytes name from int16 ByteCount
-            System.Runtime.InteropServices.Marshal.Copy(New IntPtr(m_lMapViewPtr.ToInt32 + 76), iDestBin, 0, 1)
+            System.Runtime.InteropServices.Marshal.Copy(New IntPtr(m_lMapViewPtr.ToInt64 + 76), iDestBin, 0, 1)
             ' The count comes from shared memory and may hold any value, so it is clamped to the
             ' 946 bytes after offset 78 before copying.
             If iDestBin(0) > mcMAP_SIZE - 78 Then
@@ -204,7 +207,7 @@ Err_Renamed:
             ' A zero or negative count leaves the result Nothing, not an empty string.
             If iDestBin(0) > 0 Then
 
-                CopyMemoryToStr(sDestStr, m_lMapViewPtr.ToInt32 + 78, iDestBin(0))
+                CopyMemoryToStr(sDestStr, m_lMapViewPtr.ToInt64 + 78, iDestBin(0))
 
             End If
 
@@ -219,22 +222,23 @@ Err_Renamed:
             Dim pByteArray() As Byte
             pByteArray = System.Text.Encoding.Unicode.GetBytes(Value)
             ' The length is checked in UTF-16 bytes, not characters. For example, "AB" is 4 bytes:
-            ' count 4 goes at offset 76 and four bytes at 78. The cap is 1024 - 78 = 946.
-            If pByteArray.Length > mcMAP_SIZE - 78 Then
+            ' count 4 goes at offset 76 and four bytes at 78. The name ends where priority begins,
+            ' so the cap is 178 - 78 = 100 bytes.
+            If pByteArray.Length > 178 - 78 Then
                 Err.Raise(5)
             End If
             iByteLen(0) = pByteArray.Length
             Dim lTargetPnt As IntPtr
             '        target pointer = m_lMapViewPtr + 76 ( bytes
             '           data size bytes = 2
-            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt32 + 76)
+            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt64 + 76)
             System.Runtime.InteropServices.Marshal.Copy(iByteLen, 0, lTargetPnt, 1)
 
             '        target string = m_lMapViewPtr + 78 ( bytes
             '        source str=Value str
             '           data size bytes = length
             If iByteLen(0) > 0 Then
-                CopyMemoryStr(m_lMapViewPtr.ToInt32 + 78, Value, iByteLen(0))
+                CopyMemoryStr(m_lMapViewPtr.ToInt64 + 78, Value, iByteLen(0))
             End If
 
         End Set
@@ -249,7 +253,7 @@ Err_Renamed:
             Dim lSourcePnt As IntPtr
             Dim iSourceSng(0) As Short
             ' m_lMapViewPtr + 178  ( bytes
-            lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt32 + 178)
+            lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt64 + 178)
             System.Runtime.InteropServices.Marshal.Copy(lSourcePnt, iSourceSng, 0, 1)
             Priority = iSourceSng(0)
 
@@ -262,7 +266,7 @@ Err_Renamed:
             Dim lTargetPnt As IntPtr
             Dim iTargetSng(0) As Short
             ' m_lMapViewPtr + 178  ( bytes
-            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt32 + 178)
+            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt64 + 178)
             iTargetSng(0) = Value
             System.Runtime.InteropServices.Marshal.Copy(iTargetSng, 0, lTargetPnt, 1)
 
@@ -277,7 +281,7 @@ Err_Renamed:
             Dim lSourcePnt As IntPtr
             Dim iSourceBFlag(0) As Short
             ' m_lMapViewPtr + 180  ( bytes
-            lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt32 + 180)
+            lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt64 + 180)
             System.Runtime.InteropServices.Marshal.Copy(lSourcePnt, iSourceBFlag, 0, 1)
             ' Any stored value other than 0 or 1 reads as False.
             If iSourceBFlag(0) = 0 Then
@@ -294,7 +298,7 @@ Err_Renamed:
 
             Dim lTargetPnt As IntPtr
             Dim iBFlagVal(0) As Short
-            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt32 + 180)
+            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt64 + 180)
             ' Stored as a 16-bit 0 or 1.
             If Value = False Then
                 iBFlagVal(0) = 0
@@ -318,7 +322,7 @@ Err_Renamed:
             Dim lSourcePnt As IntPtr
             Dim iCountArray(0) As Short
 
-            lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt32 + 182)
+            lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt64 + 182)
             System.Runtime.InteropServices.Marshal.Copy(lSourcePnt, iCountArray, 0, 1)
             ' Clamped to the 840 bytes between offset 184 and the end of the block.
             If iCountArray(0) > mcMAP_SIZE - 184 Then
@@ -328,7 +332,7 @@ Err_Renamed:
                 Dim iDstBin() As Byte
                 ReDim iDstBin(iCountArray(0) - 1)
                 Dim lSrcPnt2 As IntPtr
-                lSrcPnt2 = New IntPtr(m_lMapViewPtr.ToInt32 + 184)
+                lSrcPnt2 = New IntPtr(m_lMapViewPtr.ToInt64 + 184)
                 System.Runtime.InteropServices.Marshal.Copy(lSrcPnt2, iDstBin, 0, iCountArray(0))
                 ' Returns a new Byte array copied from the block. Changing it does not change
                 ' shared memory until Data is assigned.
@@ -359,8 +363,8 @@ Err_Renamed:
                 lSourceSize = UBound(Value) + 1
             End If
 
-            ' The cap is 1024 - 184 = 840 bytes.
-            If lSourceSize > mcMAP_SIZE - 184 Then
+            ' The data ends where the owner name count begins, so the cap is 440 - 184 = 256 bytes.
+            If lSourceSize > 440 - 184 Then
                 Err.Raise(5)
             End If
 
@@ -369,7 +373,7 @@ Err_Renamed:
             iCountArray(0) = lSourceSize
             Dim lTargetPnt As IntPtr
 
-            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt32 + 182)
+            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt64 + 182)
             System.Runtime.InteropServices.Marshal.Copy(iCountArray, 0, lTargetPnt, 1)
             ' now write Data
 
@@ -383,7 +387,7 @@ Err_Renamed:
 
                 Next lCnt
 
-                lTargetPnt2 = New IntPtr(m_lMapViewPtr.ToInt32 + 184)
+                lTargetPnt2 = New IntPtr(m_lMapViewPtr.ToInt64 + 184)
                 System.Runtime.InteropServices.Marshal.Copy(iDstBin, 0, lTargetPnt2, iCountArray(0))
 
 
@@ -402,7 +406,7 @@ Err_Renamed:
             '           data size bytes = 2
             Dim lSourcePnt As IntPtr
             Dim iCountArray(0) As Short
-            lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt32 + 440)
+            lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt64 + 440)
             System.Runtime.InteropServices.Marshal.Copy(lSourcePnt, iCountArray, 0, 1)
             ' Clamped to the 582 bytes after offset 442.
             If iCountArray(0) > mcMAP_SIZE - 442 Then
@@ -411,7 +415,7 @@ Err_Renamed:
             ' A zero or negative count returns Nothing.
             If iCountArray(0) > 0 Then
                 Dim sOwnerUserName As String
-                CopyMemoryToStr(sOwnerUserName, m_lMapViewPtr.ToInt32 + 442, iCountArray(0))
+                CopyMemoryToStr(sOwnerUserName, m_lMapViewPtr.ToInt64 + 442, iCountArray(0))
                 OwnerName = sOwnerUserName
 
             End If
@@ -426,20 +430,21 @@ Err_Renamed:
             Dim iByteLen(0) As Short
             Dim pByteArray() As Byte
             pByteArray = System.Text.Encoding.Unicode.GetBytes(Value)
-            ' The cap is 1024 - 442 = 582 UTF-16 bytes.
-            If pByteArray.Length > mcMAP_SIZE - 442 Then
+            ' The owner name ends where the owner identifier begins, so the cap is 542 - 442 = 100
+            ' UTF-16 bytes.
+            If pByteArray.Length > 542 - 442 Then
                 Err.Raise(5)
             End If
             iByteLen(0) = pByteArray.Length
             Dim lTargetPnt As IntPtr
             '        target pointer = m_lMapViewPtr + 440 ( bytes
             '           data size bytes = 2
-            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt32 + 440)
+            lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt64 + 440)
             System.Runtime.InteropServices.Marshal.Copy(iByteLen, 0, lTargetPnt, 1)
             '        target str=m_lMapViewPtr + 442 ( bytes
             '           data size bytes = length
             If iByteLen(0) > 0 Then
-                CopyMemoryStr(m_lMapViewPtr.ToInt32 + 442, Value, iByteLen(0))
+                CopyMemoryStr(m_lMapViewPtr.ToInt64 + 442, Value, iByteLen(0))
             End If
 
         End Set
@@ -451,7 +456,7 @@ Err_Renamed:
             End If
 
             '     by datatype dest
-            CopyMemoryToStr(OwnerGUID, m_lMapViewPtr.ToInt32 + 542, 76)
+            CopyMemoryToStr(OwnerGUID, m_lMapViewPtr.ToInt64 + 542, 76)
 
         End Get
         Set(ByVal Value As String)
@@ -460,7 +465,7 @@ Err_Renamed:
             End If
 
             '     by fixedlen length
-            CopyMemoryStr(m_lMapViewPtr.ToInt32 + 542, Value, 76)
+            CopyMemoryStr(m_lMapViewPtr.ToInt64 + 542, Value, 76)
 
         End Set
     End Property
@@ -470,7 +475,7 @@ Err_Renamed:
                 Err.Raise(13)
             End If
 
-            CopyMemoryToStr(ClientGUID, m_lMapViewPtr.ToInt32 + 618, 76)
+            CopyMemoryToStr(ClientGUID, m_lMapViewPtr.ToInt64 + 618, 76)
 
         End Get
         Set(ByVal Value As String)
@@ -478,7 +483,7 @@ Err_Renamed:
                 Err.Raise(13)
             End If
 
-            CopyMemoryStr(m_lMapViewPtr.ToInt32 + 618, Value, 76)
+            CopyMemoryStr(m_lMapViewPtr.ToInt64 + 618, Value, 76)
 
         End Set
     End Property
@@ -488,7 +493,7 @@ Err_Renamed:
                 Err.Raise(13)
             End If
 
-            CopyMemoryToStr(NextMsgGUID, m_lMapViewPtr.ToInt32 + 694, 76)
+            CopyMemoryToStr(NextMsgGUID, m_lMapViewPtr.ToInt64 + 694, 76)
 
         End Get
         Set(ByVal Value As String)
@@ -496,7 +501,7 @@ Err_Renamed:
                 Err.Raise(13)
             End If
 
-            CopyMemoryStr(m_lMapViewPtr.ToInt32 + 694, Value, 76)
+            CopyMemoryStr(m_lMapViewPtr.ToInt64 + 694, Value, 76)
 
         End Set
     End Property
@@ -506,7 +511,7 @@ Err_Renamed:
                 Err.Raise(13)
             End If
 
-            CopyMemoryToStr(HeadGUID, m_lMapViewPtr.ToInt32 + 770, 76)
+            CopyMemoryToStr(HeadGUID, m_lMapViewPtr.ToInt64 + 770, 76)
 
         End Get
         Set(ByVal Value As String)
@@ -514,7 +519,7 @@ Err_Renamed:
                 Err.Raise(13)
             End If
 
-            CopyMemoryStr(m_lMapViewPtr.ToInt32 + 770, Value, 76)
+            CopyMemoryStr(m_lMapViewPtr.ToInt64 + 770, Value, 76)
 
         End Set
     End Property

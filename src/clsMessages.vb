@@ -60,6 +60,7 @@ Friend Class clsMessages
 		If m_lMapViewPtr.Equals(IntPtr.Zero) Then
 			
 			CloseHandle(m_lFileHandle) 'ignore errors but use then to return most sig error to caller
+			m_lFileHandle = IntPtr.Zero
 			Err.Raise(Err.LastDllError)
 		End If
 		
@@ -118,6 +119,7 @@ Create_Error:
 		If m_lMapViewPtr.Equals(IntPtr.Zero) Then
 			
 			CloseHandle(m_lFileHandle) 'ignore errors but use then to return most sig error to caller
+			m_lFileHandle = IntPtr.Zero
 			Err.Raise(Err.LastDllError)
 		End If
 		
@@ -159,14 +161,14 @@ Load_Error:
 			Dim sGUID As String
 			If (m_lFileHandle.Equals(IntPtr.Zero) Or m_lMapViewPtr.Equals(IntPtr.Zero)) Then Err.Raise(13)
 			' 76 bytes is twice the 38-character name length.
-			CopyMemoryToStr(sGUID, m_lMapViewPtr.ToInt32(), 76)
+			CopyMemoryToStr(sGUID, m_lMapViewPtr.ToInt64(), 76)
 			FirstMsgGUID = sGUID
 		End Get
 		Set(ByVal Value As String)
 			
 			If (m_lFileHandle.Equals(IntPtr.Zero) Or m_lMapViewPtr.Equals(IntPtr.Zero)) Then Err.Raise(13)
 			If Len(Value) <> 38 Then Err.Raise(160)
-			CopyMemoryStr(m_lMapViewPtr.ToInt32(), Value, 76)
+			CopyMemoryStr(m_lMapViewPtr.ToInt64(), Value, 76)
 		End Set
 	End Property
 	
@@ -194,11 +196,12 @@ FirstMsg_Exit:
 			lMsg = Nothing
 			Exit Property
 FirstMsg_Error: 
-			' Errors are not rethrown, so the caller just sees Nothing.
+			' Errors are logged, not rethrown, so the caller just sees Nothing.
 			FirstMsg = Nothing
 			
 			gErrObj.Add(CStr(Err.Number), , , , Today, TimeOfDay, , mcMODULE_NAME, "FirstMsg[Get]", , , , , gWarningLevel)
 			gErrObj.AddlText = ""
+			gErrObj.LogError()
 			gErrObj.Clear()
 			
 			Resume FirstMsg_Exit

@@ -10,7 +10,7 @@ Public Class frmMsgQueue
 
     Private Const mcMODULE_NAME As String = "frmMsgQueue"
     Private m_bUnload As Boolean
-    Private m_lDisconnectTime As Single
+    Private m_lDisconnectTime As Date
     Private m_bInactivityInProgress As Boolean
     Private m_bPanelEventWarning As Boolean
     Private m_bDisconnecting As Boolean
@@ -25,7 +25,7 @@ Public Class frmMsgQueue
     Public Parent_Renamed As clsMsgQueue
 
     Private Declare Function CoCreateGuid Lib "OLE32.DLL" (ByRef pguid As GUID) As Integer
-    Private Declare Function StringFromGUID2 Lib "OLE32.DLL" (ByRef pguid As GUID, ByVal lpsz As Integer, ByVal cbMax As Integer) As Integer
+    Private Declare Function StringFromGUID2 Lib "OLE32.DLL" (ByRef pguid As GUID, ByVal lpsz As IntPtr, ByVal cbMax As Integer) As Integer
     Public Shared key1 As New System.Object
     Public Shared key2 As New System.Object
     Public Shared statKey As New System.Object
@@ -208,7 +208,7 @@ PROC_ERR:
 
                     If Not LastMsg Is Nothing Then
                         If LastMsg.Auto_Renamed Then
-                            If Date.Now.TimeOfDay.TotalSeconds >= m_lDisconnectTime Then
+                            If Date.Now >= m_lDisconnectTime Then
                                 'Disconnect after 'm_iInactivityTimeout' seconds
                                 m_bInactivityInProgress = True
                                 Parent_Renamed.RaiseInactiveSession()
@@ -218,7 +218,7 @@ PROC_ERR:
                                 lastGUID = LastMsg.szGUID
 
                                 'Retrigger inactivity if a message was sent
-                                m_lDisconnectTime = CSng(Date.Now.TimeOfDay.TotalSeconds + m_iInactivityTimeout)
+                                m_lDisconnectTime = Date.Now.AddSeconds(m_iInactivityTimeout)
                             End If
                         End If
 
@@ -372,7 +372,7 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
         m_bInactivityInProgress = False
-        m_lDisconnectTime = CSng(Date.Now.TimeOfDay.TotalSeconds + m_iInactivityTimeout)
+        m_lDisconnectTime = Date.Now.AddSeconds(m_iInactivityTimeout)
 
 PROC_EXIT:
         On Error Resume Next
@@ -427,7 +427,7 @@ PROC_ERR:
 
         GCH1 = System.Runtime.InteropServices.GCHandle.Alloc(szTemp, System.Runtime.InteropServices.GCHandleType.Pinned)
         pszTemp = GCH1.AddrOfPinnedObject
-        Status = StringFromGUID2(pguid, (pszTemp).ToInt32, 39)
+        Status = StringFromGUID2(pguid, pszTemp, 39)
         GCH1.Free()
         szGUID = szTemp
 

@@ -116,7 +116,7 @@ ErrHandler:
 	''' already ends with one. If NumBytes is larger than the encoded length, Marshal.Copy throws.
 	''' lMemPtr must point to at least NumBytes writable bytes.
 	''' </summary>
-	Public Sub CopyMemoryStr(ByVal lMemPtr As Integer, ByVal strval As String, ByVal NumBytes As Integer)
+	Public Sub CopyMemoryStr(ByVal lMemPtr As Long, ByVal strval As String, ByVal NumBytes As Integer)
 		'**********************************************************************************
 		'   Descrip: Copies a string to memory pointed to by lMemPtr
 		'
@@ -142,7 +142,7 @@ ErrHandler:
 	''' Reads NumBytes bytes and decodes them as UTF-16. Any null characters inside that range stay
 	''' in strval and are not trimmed. A NumBytes of zero gives an empty string.
 	''' </summary>
-	Public Sub CopyMemoryToStr(ByRef strval As String, ByVal lMemPtr As Integer, ByVal NumBytes As Integer)
+	Public Sub CopyMemoryToStr(ByRef strval As String, ByVal lMemPtr As Long, ByVal NumBytes As Integer)
 		
 		'**********************************************************************************
 		'   Descrip: Copies a string to memory pointed to by lMemPtr

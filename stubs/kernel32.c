@@ -24,9 +24,6 @@
 #define ERROR_INVALID_HANDLE 6
 #define ERROR_ALREADY_EXISTS 183
 #define HEADER 4096
-#ifndef MAP_32BIT
-#define MAP_32BIT 0
-#endif
 
 typedef struct { int32_t handles; int32_t size; } header;
 
@@ -34,10 +31,9 @@ static char (*names)[256];
 static long slots;
 static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
 
-/* The callers keep view addresses in 32-bit Integers, so views lie below 2 GiB. */
 static void *map(int fd, size_t length)
 {
-    void *p = mmap(NULL, length, PROT_READ | PROT_WRITE, MAP_SHARED | MAP_32BIT, fd, 0);
+    void *p = mmap(NULL, length, PROT_READ | PROT_WRITE, MAP_SHARED, fd, 0);
     return p == MAP_FAILED ? NULL : p;
 }
 

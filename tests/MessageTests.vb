@@ -27,9 +27,19 @@ Public Class MessageTests
     Public Sub FieldsPastTheirRoomRaise5()
         Dim Msg As New clsMessage()
         Assert.Equal(0, Msg.Create(NewGUID()))
-        Assert.Equal(5, ErrorOf(Sub() Msg.Name = New String("n"c, 474)))
-        Assert.Equal(5, ErrorOf(Sub() Msg.Data = New Byte(840) {}))
-        Assert.Equal(5, ErrorOf(Sub() Msg.OwnerName = New String("o"c, 292)))
+        Msg.Priority = 7
+        Msg.OwnerGUID = Msg.szGUID
+        Assert.Equal(5, ErrorOf(Sub() Msg.Name = New String("n"c, 51)))
+        Assert.Equal(5, ErrorOf(Sub() Msg.OwnerName = New String("o"c, 51)))
+        Assert.Equal(5, ErrorOf(Sub() Msg.Data = New Byte(256) {}))
+
+        ' A full field ends where the next one begins.
+        Msg.Name = New String("n"c, 50)
+        Msg.OwnerName = New String("o"c, 50)
+        Msg.Data = New Byte(255) {}
+        Assert.Equal(7, Msg.Priority)
+        Assert.Equal(New String("o"c, 50), Msg.OwnerName)
+        Assert.Equal(Msg.szGUID, Msg.OwnerGUID)
     End Sub
 
     <Fact>
