@@ -38,27 +38,26 @@ Friend Class clsMessage
         ' A braced GUID string is 38 characters, which fills the 76 UTF-16 bytes reserved for each
         ' identifier field.
         If Len(sGUID) <> 38 Then
-            Err.Raise(160)
+            Err.Raise(ERROR_BAD_ARGUMENTS)
         End If
 
-        ' The section is named by the identifier so other processes can open it with Load. &H4 is
-        ' PAGE_READWRITE.
-        m_lFileHandle = CreateFileMapping(InvalidHandleValue, IntPtr.Zero, &H4, 0, mcMAP_SIZE, sGUID)
+        ' The section is named by the identifier so other processes can open it with Load.
+        m_lFileHandle = CreateFileMapping(InvalidHandleValue, IntPtr.Zero, PAGE_READWRITE, 0, mcMAP_SIZE, sGUID)
 
 
         Dim lLastError As Integer
         If m_lFileHandle.Equals(IntPtr.Zero) Then
             lLastError = Err.LastDllError
         Else
-            lLastError = 0
+            lLastError = SUCCESS
         End If
 
         If m_lFileHandle.Equals(IntPtr.Zero) Then
             Err.Raise(lLastError)
         End If
 
-        ' A size of zero maps the whole section. &H2 is FILE_MAP_WRITE, which also allows reads.
-        m_lMapViewPtr = MapViewOfFile(m_lFileHandle, &H2, 0, 0, IntPtr.Zero)
+        ' A size of zero maps the whole section. FILE_MAP_WRITE also allows reads.
+        m_lMapViewPtr = MapViewOfFile(m_lFileHandle, FILE_MAP_WRITE, 0, 0, IntPtr.Zero)
 
         If m_lMapViewPtr.Equals(IntPtr.Zero) Then
             ' The section handle is closed here so a failed map does not leave it open. The
@@ -70,7 +69,7 @@ Friend Class clsMessage
 
         ' increment usage only if this isnt the first instance of the shared memory
 
-        If lLastError <> 183 Then 'ERROR_ALREADY_EXISTS
+        If lLastError <> ERROR_ALREADY_EXISTS Then
             ' Stamps the identifier into the first 76 bytes so szGUID can read it back from any
             ' process.
             CopyMemoryStr(m_lMapViewPtr.ToInt64, sGUID, 76)
@@ -105,18 +104,18 @@ Err_Renamed:
         Dim lLastError As Integer
 
         If Len(sGUID) <> 38 Then
-            Err.Raise(160)
+            Err.Raise(ERROR_BAD_ARGUMENTS)
         End If
 
         ' This only opens an existing section. An unknown identifier fails with the system error
         ' instead of creating one.
-        m_lFileHandle = OpenFileMapping(&H2, False, sGUID)
+        m_lFileHandle = OpenFileMapping(FILE_MAP_WRITE, False, sGUID)
 
         If m_lFileHandle.Equals(IntPtr.Zero) Then
             lLastError = Err.LastDllError
 
         Else
-            lLastError = 0
+            lLastError = SUCCESS
 
         End If
 
@@ -124,7 +123,7 @@ Err_Renamed:
             Err.Raise(lLastError)
         End If
 
-        m_lMapViewPtr = MapViewOfFile(m_lFileHandle, &H2, 0, 0, IntPtr.Zero)
+        m_lMapViewPtr = MapViewOfFile(m_lFileHandle, FILE_MAP_WRITE, 0, 0, IntPtr.Zero)
 
         If m_lMapViewPtr.Equals(IntPtr.Zero) Then
             CloseHandle(m_lFileHandle)
@@ -177,7 +176,7 @@ Err_Renamed:
 
             ' Every accessor raises error 13 unless Create or Load has succeeded on this instance.
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
 
             End If
 
@@ -188,7 +187,7 @@ Err_Renamed:
     Public Property Name() As String
         Get
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             '      source data offset = m_lMapViewPtr + 76 ( bytes
@@ -217,7 +216,7 @@ Err_Renamed:
         Set(ByVal Value As String)
             Dim iByteLen(0) As Short
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
             Dim pByteArray() As Byte
             pByteArray = System.Text.Encoding.Unicode.GetBytes(Value)
@@ -247,7 +246,7 @@ Err_Renamed:
         Get
 
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             Dim lSourcePnt As IntPtr
@@ -260,7 +259,7 @@ Err_Renamed:
         End Get
         Set(ByVal Value As Short)
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             Dim lTargetPnt As IntPtr
@@ -275,7 +274,7 @@ Err_Renamed:
     Public Property Auto_Renamed() As Boolean
         Get
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             Dim lSourcePnt As IntPtr
@@ -293,7 +292,7 @@ Err_Renamed:
         End Get
         Set(ByVal Value As Boolean)
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             Dim lTargetPnt As IntPtr
@@ -317,7 +316,7 @@ Err_Renamed:
             '        source bytes=m_lMapViewPtr + 184 ( bytes
             '           data size bytes = (src int16)
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
             Dim lSourcePnt As IntPtr
             Dim iCountArray(0) As Short
@@ -348,7 +347,7 @@ Err_Renamed:
         Set(ByVal Value As Object)
 
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             Dim lSourceSize As Integer
@@ -399,7 +398,7 @@ Err_Renamed:
         Get
 
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             '      source data offset = m_lMapViewPtr + 440 ( bytes
@@ -424,7 +423,7 @@ Err_Renamed:
         Set(ByVal Value As String)
 
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             Dim iByteLen(0) As Short
@@ -452,7 +451,7 @@ Err_Renamed:
     Public Property OwnerGUID() As String
         Get
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             '     by datatype dest
@@ -461,7 +460,7 @@ Err_Renamed:
         End Get
         Set(ByVal Value As String)
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             '     by fixedlen length
@@ -472,7 +471,7 @@ Err_Renamed:
     Public Property ClientGUID() As String
         Get
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             CopyMemoryToStr(ClientGUID, m_lMapViewPtr.ToInt64 + 618, 76)
@@ -480,7 +479,7 @@ Err_Renamed:
         End Get
         Set(ByVal Value As String)
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             CopyMemoryStr(m_lMapViewPtr.ToInt64 + 618, Value, 76)
@@ -490,7 +489,7 @@ Err_Renamed:
     Public Property NextMsgGUID() As String
         Get
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             CopyMemoryToStr(NextMsgGUID, m_lMapViewPtr.ToInt64 + 694, 76)
@@ -498,7 +497,7 @@ Err_Renamed:
         End Get
         Set(ByVal Value As String)
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             CopyMemoryStr(m_lMapViewPtr.ToInt64 + 694, Value, 76)
@@ -508,7 +507,7 @@ Err_Renamed:
     Public Property HeadGUID() As String
         Get
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             CopyMemoryToStr(HeadGUID, m_lMapViewPtr.ToInt64 + 770, 76)
@@ -516,7 +515,7 @@ Err_Renamed:
         End Get
         Set(ByVal Value As String)
             If (m_lFileHandle.Equals(IntPtr.Zero)) Or (m_lMapViewPtr.Equals(IntPtr.Zero)) Then
-                Err.Raise(13)
+                Err.Raise(ERROR_INVALID_DATA)
             End If
 
             CopyMemoryStr(m_lMapViewPtr.ToInt64 + 770, Value, 76)

@@ -38,17 +38,17 @@ Friend Class clsMessages
 		Dim lLastError As Integer
 		On Error GoTo Create_Error
 		' The name must be exactly 38 characters, matching the fixed string and the slot.
-		If Len(sGUID) <> 38 Then Err.Raise(160)
+		If Len(sGUID) <> 38 Then Err.Raise(ERROR_BAD_ARGUMENTS)
 		
 		m_szGUID.Value = sGUID
 		' the INVALID_HANDLE_VALUE = -1, it tells the api we want to use the paging file
-		m_lFileHandle = CreateFileMapping(InvalidHandleValue, IntPtr.Zero, 4, 0, 1024, sGUID) 'PAGE_READWRITE
+		m_lFileHandle = CreateFileMapping(InvalidHandleValue, IntPtr.Zero, PAGE_READWRITE, 0, 1024, sGUID)
 		If m_lFileHandle.Equals(IntPtr.Zero) Then
 			lLastError = Err.LastDllError
-		ElseIf Err.LastDllError = 183 Then
-			lLastError = 183
+		ElseIf Err.LastDllError = ERROR_ALREADY_EXISTS Then
+			lLastError = ERROR_ALREADY_EXISTS
 		Else
-			lLastError = 0
+			lLastError = SUCCESS
 		End If
 		
 		If m_lFileHandle.Equals(IntPtr.Zero) Then
@@ -56,7 +56,7 @@ Friend Class clsMessages
 		End If
 		
 		' A byte count of zero maps the whole 1024-byte block.
-		m_lMapViewPtr = MapViewOfFile(m_lFileHandle, 2, 0, 0, IntPtr.Zero) 'FILE_MAP_WRITE
+		m_lMapViewPtr = MapViewOfFile(m_lFileHandle, FILE_MAP_WRITE, 0, 0, IntPtr.Zero)
 		If m_lMapViewPtr.Equals(IntPtr.Zero) Then
 			
 			CloseHandle(m_lFileHandle) 'ignore errors but use then to return most sig error to caller
@@ -66,7 +66,7 @@ Friend Class clsMessages
 		
 		' Only the creator seeds the slot. Storing the queue's own name there marks the queue as
 		' empty, which FirstMsg tests.
-		If lLastError <> 183 Then
+		If lLastError <> ERROR_ALREADY_EXISTS Then
 			' it was just created
 			' doesn't matter what the message stuff is, as the first thing to
 			' do will to be to change it anyway
@@ -99,23 +99,23 @@ Create_Error:
 	Public Function Load(ByVal sGUID As String) As Integer
 		Dim lLastError As Integer
 		On Error GoTo Load_Error
-		If Len(sGUID) <> 38 Then Err.Raise(160)
+		If Len(sGUID) <> 38 Then Err.Raise(ERROR_BAD_ARGUMENTS)
 		
 		m_szGUID.Value = sGUID
 		' Only opens an existing mapping, so this fails if no process has created the queue yet.
 		' It never seeds the slot.
-		m_lFileHandle = OpenFileMapping(2, False, sGUID) 'FILE_MAP_WRITE
+		m_lFileHandle = OpenFileMapping(FILE_MAP_WRITE, False, sGUID)
 		If m_lFileHandle.Equals(IntPtr.Zero) Then
 			lLastError = Err.LastDllError
 		Else
-			lLastError = 0
+			lLastError = SUCCESS
 		End If
 		
 		If m_lFileHandle.Equals(IntPtr.Zero) Then
 			Err.Raise(lLastError)
 		End If
 		
-		m_lMapViewPtr = MapViewOfFile(m_lFileHandle, 2, 0, 0, IntPtr.Zero) 'FILE_MAP_WRITE
+		m_lMapViewPtr = MapViewOfFile(m_lFileHandle, FILE_MAP_WRITE, 0, 0, IntPtr.Zero)
 		If m_lMapViewPtr.Equals(IntPtr.Zero) Then
 			
 			CloseHandle(m_lFileHandle) 'ignore errors but use then to return most sig error to caller
@@ -159,15 +159,15 @@ Load_Error:
 		Get
 			
 			Dim sGUID As String
-			If (m_lFileHandle.Equals(IntPtr.Zero) Or m_lMapViewPtr.Equals(IntPtr.Zero)) Then Err.Raise(13)
+			If (m_lFileHandle.Equals(IntPtr.Zero) Or m_lMapViewPtr.Equals(IntPtr.Zero)) Then Err.Raise(ERROR_INVALID_DATA)
 			' 76 bytes is twice the 38-character name length.
 			CopyMemoryToStr(sGUID, m_lMapViewPtr.ToInt64(), 76)
 			FirstMsgGUID = sGUID
 		End Get
 		Set(ByVal Value As String)
 			
-			If (m_lFileHandle.Equals(IntPtr.Zero) Or m_lMapViewPtr.Equals(IntPtr.Zero)) Then Err.Raise(13)
-			If Len(Value) <> 38 Then Err.Raise(160)
+			If (m_lFileHandle.Equals(IntPtr.Zero) Or m_lMapViewPtr.Equals(IntPtr.Zero)) Then Err.Raise(ERROR_INVALID_DATA)
+			If Len(Value) <> 38 Then Err.Raise(ERROR_BAD_ARGUMENTS)
 			CopyMemoryStr(m_lMapViewPtr.ToInt64(), Value, 76)
 		End Set
 	End Property

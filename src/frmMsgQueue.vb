@@ -398,7 +398,7 @@ PROC_ERR:
         Status = 1
         szNewGUID = System.Guid.NewGuid.ToString("B")
 
-        Status = 0
+        Status = SUCCESS
 
 PROC_EXIT:
         On Error Resume Next
@@ -431,7 +431,7 @@ PROC_ERR:
         GCH1.Free()
         szGUID = szTemp
 
-        Status = 0
+        Status = SUCCESS
 
 PROC_EXIT:
         On Error Resume Next
