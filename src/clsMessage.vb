@@ -336,7 +336,6 @@ Err_Renamed:
                 ' Returns a new Byte array copied from the block. Changing it does not change
                 ' shared memory until Data is assigned.
                 Data = iDstBin
-                iDstBin = Nothing
 
             Else
                 Data = Nothing

@@ -77,7 +77,7 @@ Public Class frmMsgQueue
             Err.Raise(Status)
         End If
 
-        tmrWorker.Interval = CInt(gStandardPollRate)
+        tmrWorker.Interval = gStandardPollRate
         tmrWorker.Enabled = True
 
 PROC_EXIT:
@@ -387,10 +387,6 @@ PROC_ERR:
     End Sub
 
     Private Function GetGUID(ByRef szNewGUID As String) As Integer
-        Dim pguid As GUID
-
-        pguid.Initialize()
-
         On Error GoTo PROC_ERR
 
         Dim Status As Integer
@@ -566,7 +562,7 @@ PROC_ERR:
             Err.Raise(Status)
         End If
 
-        tmrWorker.Interval = CInt(gStandardPollRate)
+        tmrWorker.Interval = gStandardPollRate
         tmrWorker.Enabled = True
 
 PROC_EXIT:

@@ -164,8 +164,6 @@ ErrHandler:
 
         strval = System.Text.Encoding.Unicode.GetString(bval)
 
-        strval = strval.ToString
-
         Erase bval
 
     End Sub
