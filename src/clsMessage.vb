@@ -250,11 +250,11 @@ Err_Renamed:
             End If
 
             Dim lSourcePnt As IntPtr
-            Dim iSourceSng(0) As Short
+            Dim iSourcePriority(0) As Short
             ' m_lMapViewPtr + 178  ( bytes
             lSourcePnt = New IntPtr(m_lMapViewPtr.ToInt64 + 178)
-            System.Runtime.InteropServices.Marshal.Copy(lSourcePnt, iSourceSng, 0, 1)
-            Priority = iSourceSng(0)
+            System.Runtime.InteropServices.Marshal.Copy(lSourcePnt, iSourcePriority, 0, 1)
+            Priority = iSourcePriority(0)
 
         End Get
         Set(ByVal Value As Short)
@@ -263,11 +263,11 @@ Err_Renamed:
             End If
 
             Dim lTargetPnt As IntPtr
-            Dim iTargetSng(0) As Short
+            Dim iTargetPriority(0) As Short
             ' m_lMapViewPtr + 178  ( bytes
             lTargetPnt = New IntPtr(m_lMapViewPtr.ToInt64 + 178)
-            iTargetSng(0) = Value
-            System.Runtime.InteropServices.Marshal.Copy(iTargetSng, 0, lTargetPnt, 1)
+            iTargetPriority(0) = Value
+            System.Runtime.InteropServices.Marshal.Copy(iTargetPriority, 0, lTargetPnt, 1)
 
         End Set
     End Property

@@ -175,7 +175,7 @@ Load_Error:
 	Public ReadOnly Property FirstMsg() As clsMessage
 		Get
 			On Error GoTo FirstMsg_Error
-			Dim lMsg As clsMessage
+			Dim oMsg As clsMessage
 			Dim sNextGUID As String
 			Dim lLastError As Integer
 			
@@ -183,17 +183,17 @@ Load_Error:
 			' A first-message slot equal to the queue's own name means nothing is queued, so
 			' FirstMsg returns Nothing.
 			If sNextGUID <> m_szGUID.Value Then
-				lMsg = New clsMessage
-				lLastError = lMsg.Load(sNextGUID)
+				oMsg = New clsMessage
+				lLastError = oMsg.Load(sNextGUID)
 				If lLastError Then
 					Err.Raise(lLastError)
 				Else
-					FirstMsg = lMsg
+					FirstMsg = oMsg
 				End If
 			End If
 FirstMsg_Exit: 
 			On Error Resume Next
-			lMsg = Nothing
+			oMsg = Nothing
 			Exit Property
 FirstMsg_Error: 
 			' Errors are logged, not rethrown, so the caller just sees Nothing.

@@ -10,7 +10,7 @@ Public Class frmMsgQueue
 
     Private Const mcMODULE_NAME As String = "frmMsgQueue"
     Private m_bUnload As Boolean
-    Private m_lDisconnectTime As Date
+    Private m_dDisconnectTime As Date
     Private m_bInactivityInProgress As Boolean
     Private m_bPanelEventWarning As Boolean
     Private m_bDisconnecting As Boolean
@@ -190,7 +190,7 @@ PROC_ERR:
         Dim Checksum As Integer
         Dim temp, i As Integer
         Dim vData_Spec As Byte
-        Dim test_data() As Byte
+        Dim frame_data() As Byte
 
         tmrWorker.Enabled = False 'Disable within this routine only
 
@@ -208,7 +208,7 @@ PROC_ERR:
 
                     If Not LastMsg Is Nothing Then
                         If LastMsg.Auto_Renamed Then
-                            If Date.Now >= m_lDisconnectTime Then
+                            If Date.Now >= m_dDisconnectTime Then
                                 'Disconnect after 'm_iInactivityTimeout' seconds
                                 m_bInactivityInProgress = True
                                 Parent_Renamed.RaiseInactiveSession()
@@ -218,7 +218,7 @@ PROC_ERR:
                                 lastGUID = LastMsg.szGUID
 
                                 'Retrigger inactivity if a message was sent
-                                m_lDisconnectTime = Date.Now.AddSeconds(m_iInactivityTimeout)
+                                m_dDisconnectTime = Date.Now.AddSeconds(m_iInactivityTimeout)
                             End If
                         End If
 
@@ -248,7 +248,7 @@ PROC_ERR:
 
                 If bIsNetwork Then
 
-                    ReDim test_data(UBound(m_CurrentMsg.FirstMsg.Data))
+                    ReDim frame_data(UBound(m_CurrentMsg.FirstMsg.Data))
 
                     iMsg = m_CurrentMsg.FirstMsg.Data(13)
                     Len_Renamed = LoByte(UBound(m_CurrentMsg.FirstMsg.Data) + 1)
@@ -261,13 +261,13 @@ PROC_ERR:
                         If Not key1 Is Nothing Then
 
                             For i = 0 To UBound(m_CurrentMsg.FirstMsg.Data)
-                                test_data(i) = m_CurrentMsg.FirstMsg.Data(i)
+                                frame_data(i) = m_CurrentMsg.FirstMsg.Data(i)
                             Next i
 
-                            test_data(18) = HashAlgo(Len_Renamed, iMsg, 1)
-                            test_data(19) = HashAlgo(Len_Renamed, iMsg, 2)
+                            frame_data(18) = HashAlgo(Len_Renamed, iMsg, 1)
+                            frame_data(19) = HashAlgo(Len_Renamed, iMsg, 2)
 
-                            m_CurrentMsg.FirstMsg.Data = test_data
+                            m_CurrentMsg.FirstMsg.Data = frame_data
 
                         End If
 
@@ -280,15 +280,15 @@ PROC_ERR:
                     Dim Spec_Data As Byte() = New Byte(Q - 3) {}
 
                     For i = 0 To UBound(m_CurrentMsg.FirstMsg.Data)
-                        test_data(i) = m_CurrentMsg.FirstMsg.Data(i)
+                        frame_data(i) = m_CurrentMsg.FirstMsg.Data(i)
                     Next
 
                     For temp = 14 To UBound(Spec_Data)
                         vData_Spec = CByte(m_CurrentMsg.FirstMsg.Data(temp) Xor R)
-                        test_data(temp) = vData_Spec
+                        frame_data(temp) = vData_Spec
                     Next
 
-                    m_CurrentMsg.FirstMsg.Data = test_data
+                    m_CurrentMsg.FirstMsg.Data = frame_data
 
                     For temp = 0 To UBound(Spec_Data)
                         Spec_Data(temp) = m_CurrentMsg.FirstMsg.Data(temp)
@@ -300,13 +300,13 @@ PROC_ERR:
                     Lo = LoByte(Checksum)
 
                     For i = 0 To UBound(m_CurrentMsg.FirstMsg.Data)
-                        test_data(i) = m_CurrentMsg.FirstMsg.Data(i)
+                        frame_data(i) = m_CurrentMsg.FirstMsg.Data(i)
                     Next
 
-                    test_data(Q - 2) = R
-                    test_data(Q - 1) = Lo
+                    frame_data(Q - 2) = R
+                    frame_data(Q - 1) = Lo
 
-                    m_CurrentMsg.FirstMsg.Data = test_data
+                    m_CurrentMsg.FirstMsg.Data = frame_data
 
                 End If
 
@@ -372,7 +372,7 @@ PROC_ERR:
         On Error GoTo PROC_ERR
 
         m_bInactivityInProgress = False
-        m_lDisconnectTime = Date.Now.AddSeconds(m_iInactivityTimeout)
+        m_dDisconnectTime = Date.Now.AddSeconds(m_iInactivityTimeout)
 
 PROC_EXIT:
         On Error Resume Next
